@@ -10,13 +10,15 @@ Public Class JobTests
         Assert.Contains("images/lookupimages/list.png"" /> List 1</h2>", page.Html)
         Assert.Contains("id=""NormalPermissiondDiv""", page.Html)
         Assert.DoesNotContain("id=""PropPermissionsDiv""", page.Html)
+        Assert.Contains("id=""AD_UI1""", page.Html)
         For Each entry As String In {"Admin 1</td><td>A", "User 1</td><td>V", "Local 1</td><td>V", "AD 1</td><td>M"}
             Assert.Contains("<td>" & entry & "</td>", page.Html)
         Next
 
-        ' from the password-list tree's context menu: the list id "1" XOR-encoded with the key 9119
-        Dim fromTree As New Browser(SignIn(1).Replace("PasswordListID=1", "PasswordListID=999"), "?ContextMenu=True&SortSeed=" & Hex(AscW("1"c) Xor AscW("9"c)).PadLeft(2, "0"c))
+        ' from the password-list tree's context menu (the list id "1" XOR-encoded with the key 9119), under forms authentication
+        Dim fromTree As New Browser(SignIn(1).Replace("PasswordListID=1", "PasswordListID=999") & "&FormsBasedAuthentication=True", "?ContextMenu=True&SortSeed=" & Hex(AscW("1"c) Xor AscW("9"c)).PadLeft(2, "0"c))
         Assert.Contains("List 1</h2>", fromTree.Html)
+        Assert.DoesNotContain("id=""AD_UI1""", fromTree.Html)
     End Sub
 
     <Fact>

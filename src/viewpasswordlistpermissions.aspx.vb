@@ -72,7 +72,8 @@ Partial Class passwords_Shared_viewpasswordlistpermissions
 
         If PasswordListAccess.Rows.Count = 0 Then
             HttpContext.Current.Session("FunctionCall") = "Page = " & Page.Request.Url.AbsolutePath & ", Method = " & System.Reflection.MethodInfo.GetCurrentMethod.Name.ToString
-            Response.Redirect("/error/recordnotfound.aspx", False)
+            Session.Remove("PasswordListID")
+            Response.Redirect("/error/recordnotfound.aspx", True)
         Else
             For Each Row As DataRow In PasswordListAccess.Rows
 

@@ -14,7 +14,17 @@ Public Class RuleTests
     <Fact>
     Public Sub AccessIsTheHighestOfTheUsersOwnAndGroupEntries()
         Seed(20)
-        Assert.EndsWith("/error/recordnotfound.aspx", New Browser(SignIn(20, "nobody")).Location)
+        Dim nobody As New Browser(SignIn(20, "nobody"))
+        Assert.EndsWith("/error/recordnotfound.aspx", nobody.Location)
+        Assert.DoesNotContain("Admin 20", nobody.Body)
+
+        ' a list the user can't access, opened from the tree (list "19" XOR-encoded with the key 9119), while his own list's page is still open
+        Seed(19)
+        Dim user As New Browser(SignIn(20, "user"))
+        user.Open("?ContextMenu=True&SortSeed=0808")
+        Assert.EndsWith("/error/recordnotfound.aspx", user.Location)
+        user.PostBack("RadAjaxManager1", "Rebind")
+        Assert.DoesNotContain("Admin 19", user.Html)
         Assert.Contains("List 20</h2>", New Browser(SignIn(20, "nobody") & "&NavigatedFromAdministration=True").Html)
 
         Assert.Contains("stLink_Disabled""", New Browser(SignIn(20, "user")).Html)

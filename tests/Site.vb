@@ -53,6 +53,7 @@ Public Class Browser
     Private ReadOnly Client As New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer, .AllowAutoRedirect = False})
     Private PageUrl As String
     Public Html As String
+    Public Body As String
     Public Location As String
 
     Public Sub New(session As String, Optional query As String = "")
@@ -97,11 +98,12 @@ Public Class Browser
         End Get
     End Property
 
-    ''' <summary>Keeps the last page's HTML across redirects, and the redirect's target.</summary>
+    ''' <summary>Keeps the last page's HTML across redirects, the redirect's target and the last response's body.</summary>
     Private Sub Send(request As HttpRequestMessage)
         Dim response As HttpResponseMessage = Client.SendAsync(request).Result
         Location = If(response.Headers.Location?.OriginalString, "")
-        If response.StatusCode = HttpStatusCode.OK Then Html = response.Content.ReadAsStringAsync().Result
+        Body = response.Content.ReadAsStringAsync().Result
+        If response.StatusCode = HttpStatusCode.OK Then Html = Body
     End Sub
 
 End Class

@@ -112,6 +112,11 @@ Partial Class passwords_Shared_viewpasswordlistpermissions
         Dim AccessType As String = ""
         Dim DeltaPermissionsReport As New DataTable
 
+        '' only the list's administrators (or a Security Administrator) may use the options other than viewing group membership ...
+        If Session("PasswordListPermissions") <> "A" And Session("NavigatedFromAdministration") <> "True" And e.Item.Text.EndsWith("Group Membership") = False Then
+            Exit Sub
+        End If
+
         Select Case e.Item.Text
 
             Case "Change Access to 'View'"

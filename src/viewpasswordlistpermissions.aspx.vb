@@ -58,9 +58,6 @@ Partial Class passwords_Shared_viewpasswordlistpermissions
 
     Sub ApplyPasswordListOptions()
 
-        Dim NotesSourcID As String = ""
-        Dim ReturnPath As String = "G"
-
         ' get password list details ...
         Dim PasswordListAccess As New DataTable
 
@@ -236,17 +233,14 @@ Partial Class passwords_Shared_viewpasswordlistpermissions
 
             Dim RadMenu1 As Telerik.Web.UI.RadMenu = e.Item.FindControl("RadMenu1")
             Dim PasswordListACLID As String = CType(e.Item, GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("PasswordListACLID").ToString
-            Dim PasswordListID As Integer
             Dim Permissions As String = CType(e.Item, GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("Permissions").ToString
             Dim SecurityGroupID As String = CType(e.Item, GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("SecurityGroupID").ToString
             Dim ADSecurityGroup As String = CType(e.Item, GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("ADSecurityGroup").ToString
             Dim UserID As String = CType(e.Item, GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("UserID").ToString
-            PasswordListID = Session("PasswordListID")
             Dim UserSecurityGroup As String = CType(e.Item, GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("UserSecurityGroup").ToString
             Dim AccessExpiresAt As String = CType(e.Item, GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("AccessExpiresAt").ToString
             Dim MobileAccess As String = CType(e.Item, GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("MobileAccess").ToString
             Dim PropagatePermissions As String = CType(e.Item, GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("PropagatePermissions").ToString
-            Dim InheritancePath As String = ""
             Dim IDType As String = ""
             Dim SiteID As String = CType(e.Item, GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("SiteID").ToString
 

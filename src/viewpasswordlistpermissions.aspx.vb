@@ -104,8 +104,8 @@ Partial Class passwords_Shared_viewpasswordlistpermissions
 
     Protected Sub RadMenu1_ItemClick(ByVal sender As Object, ByVal e As Telerik.Web.UI.RadMenuEventArgs)
 
-        Dim InheritedFromPath As String = e.Item.Value.ToString
-        Dim split As String() = InheritedFromPath.Split("¿"c)
+        Dim RadMenuItemValue As String = e.Item.Value.ToString
+        Dim split As String() = RadMenuItemValue.Split("¿"c)
         Dim AccessType As String = ""
         Dim DeltaPermissionsReport As New DataTable
 
@@ -296,11 +296,11 @@ Partial Class passwords_Shared_viewpasswordlistpermissions
                 If CType(dataItem, GridDataItem).GetDataKeyValue("AccessExpiresAt").ToString <> "" Then
 
                     If Session("UserCultureInfo").ToString <> "" Then
-                        Dim myDTFIUK As System.Globalization.DateTimeFormatInfo = New System.Globalization.CultureInfo(Session("UserCultureInfo").ToString, False).DateTimeFormat
-                        Img.ToolTip = "Access will expire at " & String.Format("{0:" & myDTFIUK.ShortDatePattern & " " & myDTFIUK.ShortTimePattern & "}", CDate(CType(dataItem, GridDataItem).GetDataKeyValue("AccessExpiresAt")))
+                        Dim DateTimeFormat As System.Globalization.DateTimeFormatInfo = New System.Globalization.CultureInfo(Session("UserCultureInfo").ToString, False).DateTimeFormat
+                        Img.ToolTip = "Access will expire at " & String.Format("{0:" & DateTimeFormat.ShortDatePattern & " " & DateTimeFormat.ShortTimePattern & "}", CDate(CType(dataItem, GridDataItem).GetDataKeyValue("AccessExpiresAt")))
                     Else
-                        Dim myDTFIUK As System.Globalization.DateTimeFormatInfo = New System.Globalization.CultureInfo(Session("CultureInfo").ToString, False).DateTimeFormat
-                        Img.ToolTip = "Access will expire at " & String.Format("{0:" & myDTFIUK.ShortDatePattern & " " & myDTFIUK.ShortTimePattern & "}", CDate(CType(dataItem, GridDataItem).GetDataKeyValue("AccessExpiresAt")))
+                        Dim DateTimeFormat As System.Globalization.DateTimeFormatInfo = New System.Globalization.CultureInfo(Session("CultureInfo").ToString, False).DateTimeFormat
+                        Img.ToolTip = "Access will expire at " & String.Format("{0:" & DateTimeFormat.ShortDatePattern & " " & DateTimeFormat.ShortTimePattern & "}", CDate(CType(dataItem, GridDataItem).GetDataKeyValue("AccessExpiresAt")))
                     End If
 
                 End If

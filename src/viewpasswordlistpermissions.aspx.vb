@@ -68,7 +68,7 @@ Partial Class passwords_Shared_viewpasswordlistpermissions
         End If
 
         If PasswordListAccess.Rows.Count = 0 Then
-            HttpContext.Current.Session("FunctionCall") = "Page = " & Page.Request.Url.AbsolutePath & ", Method = " & System.Reflection.MethodInfo.GetCurrentMethod.Name.ToString
+            HttpContext.Current.Session("FunctionCall") = "Page = " & Page.Request.Url.AbsolutePath & ", Method = " & System.Reflection.MethodInfo.GetCurrentMethod.Name
             Session.Remove("PasswordListID")
             Response.Redirect("/error/recordnotfound.aspx", True)
         Else
@@ -104,7 +104,7 @@ Partial Class passwords_Shared_viewpasswordlistpermissions
 
     Protected Sub RadMenu1_ItemClick(ByVal sender As Object, ByVal e As Telerik.Web.UI.RadMenuEventArgs)
 
-        Dim RadMenuItemValue As String = e.Item.Value.ToString
+        Dim RadMenuItemValue As String = e.Item.Value
         Dim split As String() = RadMenuItemValue.Split("¿"c)
         Dim AccessType As String = ""
         Dim DeltaPermissionsReport As New DataTable
@@ -132,7 +132,7 @@ Partial Class passwords_Shared_viewpasswordlistpermissions
                 Session("AccessExpiresAt") = split(5)
 
                 Dim OpenWindow As String = "top.openMyRadWindow('/passwords/shared/edittbapasswordlist.aspx', 520, 440);"
-                System.Web.UI.ScriptManager.RegisterStartupScript(Page, Me.GetType(), "OpenWindow", OpenWindow.ToString, True)
+                System.Web.UI.ScriptManager.RegisterStartupScript(Page, Me.GetType(), "OpenWindow", OpenWindow, True)
 
             Case "Enable/Disable Mobile Access"
 
@@ -145,7 +145,7 @@ Partial Class passwords_Shared_viewpasswordlistpermissions
 
                 Dim URL As String = "/passwords/shared/viewsecuritygroupmembership.aspx?SecurityGroupName=" & Server.UrlEncode(split(4)) & "&MemberType=" & split(3)
                 Dim Script As String = "top.openMyRadWindow('" & HttpUtility.JavaScriptStringEncode(URL) & "', 450, 550);"
-                System.Web.UI.ScriptManager.RegisterStartupScript(Page, Me.GetType(), "OpenWindow", Script.ToString, True)
+                System.Web.UI.ScriptManager.RegisterStartupScript(Page, Me.GetType(), "OpenWindow", Script, True)
 
                 RadGrid1.Rebind()
 
@@ -155,7 +155,7 @@ Partial Class passwords_Shared_viewpasswordlistpermissions
 
                 Dim URL As String = "/passwords/shared/viewsecuritygroupmembership.aspx?SecurityGroupName=" & Server.UrlEncode(split(4)) & "&MemberType=" & split(3)
                 Dim Script As String = "top.openMyRadWindow('" & HttpUtility.JavaScriptStringEncode(URL) & "', 450, 550);"
-                System.Web.UI.ScriptManager.RegisterStartupScript(Page, Me.GetType(), "OpenWindow", Script.ToString, True)
+                System.Web.UI.ScriptManager.RegisterStartupScript(Page, Me.GetType(), "OpenWindow", Script, True)
 
                 RadGrid1.Rebind()
 
@@ -164,7 +164,7 @@ Partial Class passwords_Shared_viewpasswordlistpermissions
                 Session("PasswordListACLID") = split(0)
 
                 Dim Script As String = "top.openMyRadWindow('/passwords/shared/updateaccessnotes.aspx?UpdateFor=PasswordList', 620, 540);"
-                System.Web.UI.ScriptManager.RegisterStartupScript(Page, Me.GetType(), "OpenWindow", Script.ToString, True)
+                System.Web.UI.ScriptManager.RegisterStartupScript(Page, Me.GetType(), "OpenWindow", Script, True)
 
             Case "Remove Access"
 
@@ -293,14 +293,14 @@ Partial Class passwords_Shared_viewpasswordlistpermissions
                 Dim dataItem As GridDataItem = CType(e.Item, GridDataItem)
                 Dim Img As System.Web.UI.WebControls.Image = CType(dataItem("AccessExpiresAt").FindControl("ExpiresAtImage"), System.Web.UI.WebControls.Image)
 
-                If CType(dataItem, GridDataItem).GetDataKeyValue("AccessExpiresAt").ToString <> "" Then
+                If dataItem.GetDataKeyValue("AccessExpiresAt").ToString <> "" Then
 
                     If Session("UserCultureInfo").ToString <> "" Then
                         Dim DateTimeFormat As System.Globalization.DateTimeFormatInfo = New System.Globalization.CultureInfo(Session("UserCultureInfo").ToString, False).DateTimeFormat
-                        Img.ToolTip = "Access will expire at " & String.Format("{0:" & DateTimeFormat.ShortDatePattern & " " & DateTimeFormat.ShortTimePattern & "}", CDate(CType(dataItem, GridDataItem).GetDataKeyValue("AccessExpiresAt")))
+                        Img.ToolTip = "Access will expire at " & String.Format("{0:" & DateTimeFormat.ShortDatePattern & " " & DateTimeFormat.ShortTimePattern & "}", CDate(dataItem.GetDataKeyValue("AccessExpiresAt")))
                     Else
                         Dim DateTimeFormat As System.Globalization.DateTimeFormatInfo = New System.Globalization.CultureInfo(Session("CultureInfo").ToString, False).DateTimeFormat
-                        Img.ToolTip = "Access will expire at " & String.Format("{0:" & DateTimeFormat.ShortDatePattern & " " & DateTimeFormat.ShortTimePattern & "}", CDate(CType(dataItem, GridDataItem).GetDataKeyValue("AccessExpiresAt")))
+                        Img.ToolTip = "Access will expire at " & String.Format("{0:" & DateTimeFormat.ShortDatePattern & " " & DateTimeFormat.ShortTimePattern & "}", CDate(dataItem.GetDataKeyValue("AccessExpiresAt")))
                     End If
 
                 End If
@@ -471,7 +471,7 @@ Partial Class passwords_Shared_viewpasswordlistpermissions
         GridActionsComboBox.SelectedValue = "Grid Layout Actions..."
 
         Dim JavaScript As String = "displayPopupMessage('Grid Settings Successfully Saved.');"
-        System.Web.UI.ScriptManager.RegisterStartupScript(Page, Me.GetType(), "runJavaScript", JavaScript.ToString, True)
+        System.Web.UI.ScriptManager.RegisterStartupScript(Page, Me.GetType(), "runJavaScript", JavaScript, True)
 
     End Sub
 
